@@ -1,4 +1,8 @@
 Public Class CryptPridator
+    Shared Sub New()
+        System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
+    End Sub
+
     Public Function chinese_crypt(ByVal Action As String, ByVal Key As String, ByVal Src As String) As String
         Dim Dest As String
         Dim i As Object

@@ -157,7 +157,7 @@ Public Class Symmetric
         decs.Write(mDecryptSrcStr, 0, mDecryptSrcStr.Length)
 
         decs = Nothing
-        mDecrypt = Encoding.UTF8.GetString(inms.ToArray)
+        mDecrypt = Encoding.UTF8.GetString(inms.ToArray).TrimEnd(ChrW(0))
 
         If mDecrypt <> String.Empty Then
             Return True
