@@ -156,6 +156,8 @@ Public Class Symmetric
         '寫入資料
         decs.Write(mDecryptSrcStr, 0, mDecryptSrcStr.Length)
 
+        decs.FlushFinalBlock()
+        decs.Close()
         decs = Nothing
         mDecrypt = Encoding.UTF8.GetString(inms.ToArray).TrimEnd(ChrW(0))
 
