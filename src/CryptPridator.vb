@@ -12,7 +12,6 @@ Public Class CryptPridator
         Dim ASrc As Long
         Dim AKey As Long
         Dim Temp As Integer
-        Dim CC As Object
         Dim newchar As Object
         Dest = ""
         Len_Key = Len(Key)
@@ -46,7 +45,6 @@ Public Class CryptPridator
         Dim ASrc As Integer
         Dim AKey As Integer
         Dim Temp As Integer
-        Dim CC As Object
         Dim newchar As Object
         Dest = ""
         Len_Key = Len(Key)
