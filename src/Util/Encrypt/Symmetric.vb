@@ -16,10 +16,10 @@ Public Class Symmetric
     Private mDecryptSrcStr() As Byte        '待解密原始資料
     Private mEncrypt As String              '已加密字串
     Private mDecrypt As String              '已解密字串
-    Private mSakey As String                'Base64 編碼的 Secret Key
-    Private mSaIV As String                 'Base64 編碼的 IV
-    Private mDSaKey() As Byte               '解密用 Secret Key
-    Private mDSaIV() As Byte                '解密用 IV
+    Private mSecretKey As String            'Base64 編碼的 Secret Key
+    Private mSecretIV As String             'Base64 編碼的 IV
+    Private mDeSecretKey() As Byte          '解密用 Secret Key
+    Private mDeSecretIV() As Byte           '解密用 IV
 #End Region
 
 #Region "Property"
@@ -50,25 +50,25 @@ Public Class Symmetric
 
     Public ReadOnly Property SecretKey() As String
         Get
-            Return mSakey
+            Return mSecretKey
         End Get
     End Property
 
     Public ReadOnly Property SecretIV() As String
         Get
-            Return mSaIV
+            Return mSecretIV
         End Get
     End Property
 
     Public WriteOnly Property DeSecretKey() As String
         Set(ByVal Value As String)
-            mDSaKey = Convert.FromBase64String(Value)
+            mDeSecretKey = Convert.FromBase64String(Value)
         End Set
     End Property
 
     Public WriteOnly Property DeSecretIV() As String
         Set(ByVal Value As String)
-            mDSaIV = Convert.FromBase64String(Value)
+            mDeSecretIV = Convert.FromBase64String(Value)
         End Set
     End Property
 
@@ -90,11 +90,11 @@ Public Class Symmetric
         '設定加密模式、填充模式並將產生的Secret Key 及 Salt 轉為Base64 String 以便儲存
         MyRI.Mode = CipherMode.ECB
         MyRI.Padding = PaddingMode.Zeros
-        mSakey = Convert.ToBase64String(MyRI.Key)
-        mSaIV = Convert.ToBase64String(MyRI.IV)
+        mSecretKey = Convert.ToBase64String(MyRI.Key)
+        mSecretIV = Convert.ToBase64String(MyRI.IV)
 
         '宣告及實體化加密方法，並透過Key 及 IV載入Base64 String 為 Byte
-        Dim outRI As ICryptoTransform = MyRI.CreateEncryptor(Convert.FromBase64String(mSakey), Convert.FromBase64String(mSaIV))
+        Dim outRI As ICryptoTransform = MyRI.CreateEncryptor(Convert.FromBase64String(mSecretKey), Convert.FromBase64String(mSecretIV))
 
         '宣告待加密資料的 Byte Array
         Dim FromData As Byte() = New Byte() {}
@@ -144,8 +144,8 @@ Public Class Symmetric
         RDecrypt.Padding = PaddingMode.Zeros
 
         '載入解密KEY、IV
-        RDecrypt.Key = mDSaKey
-        RDecrypt.IV = mDSaIV
+        RDecrypt.Key = mDeSecretKey
+        RDecrypt.IV = mDeSecretIV
 
         '宣告及實體化解密Stream
         Dim desRI As ICryptoTransform = RDecrypt.CreateDecryptor()
