@@ -40,8 +40,7 @@ Namespace Util.Encrypt
 
             Dim inputByte() As Byte = Encoding.UTF8.GetBytes(iAll)
             Dim hashedPwd() As Byte = (New SHA1Managed()).ComputeHash(inputByte)
-            Dim ResultStr As String = Convert.ToBase64String(hashedPwd)
-            Return ResultStr
+            Return Convert.ToBase64String(hashedPwd)
         End Function
 
         ''' <summary>
